@@ -227,7 +227,7 @@ Partial Public Class frmMain
 
 #Region "SettingsTab"
 
-    Private Sub ImportToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ImportToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ImportToolStripMenuItem.Click
 
         If OpenFileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' The chosen file overwrites settings.ini before loading, so the previous settings are
@@ -242,7 +242,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub ExportToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ExportToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportToolStripMenuItem.Click
 
         If SaveFileDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' Saved first so the exported copy holds the current settings.
@@ -257,7 +257,7 @@ Partial Public Class frmMain
 
 #Region "About"
 
-    Private Sub SendDebugInfoToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SendDebugInfoToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SendDebugInfoToolStripMenuItem.Click
 
         Dim strTmpr As String = Now & " -------------------START DEBUG OUPUT(0)---------------------" & vbCrLf
 
@@ -412,7 +412,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private Sub UserGuideonlineToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub UserGuideonlineToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UserGuideonlineToolStripMenuItem.Click
         Process.Start("http://www.vendor.example/TrackSkull_User_Guide.pdf")
     End Sub
 

@@ -113,7 +113,7 @@ Public Class frmTest
             MessageBox.Show("Please select a Controller and Port.", "Controller/Port Mismatch", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
 
-        ElseIf cmbController.Text.StartsWith("DMX") And cmbCOMPort.Text.StartsWith("COM") Then
+        ElseIf cmbController.Text.StartsWith("DMX") And Not cmbCOMPort.Text.StartsWith("ENTTEC") Then
             MessageBox.Show("DMX controllers must be connected via an ENTTEC port.")
             Exit Sub
 

@@ -3,9 +3,9 @@ Module modINIFile
     Private Declare Function WritePrivateProfileStringA Lib "kernel32.dll" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     ''' <summary>
     ''' Drops the last folder of UserAppDataPath, which in Windows Forms is the version folder, and
-    ''' keeps the trailing backslash so file names can be appended directly.
+    ''' keeps the trailing directory separator (a backslash on Windows) so file names can be appended directly.
     ''' </summary>
-    Public strINIFilePath As String = Application.UserAppDataPath.Substring(0, Application.UserAppDataPath.LastIndexOf("\")) & "\"
+    Public strINIFilePath As String = Application.UserAppDataPath.Substring(0, Application.UserAppDataPath.LastIndexOf(IO.Path.DirectorySeparatorChar)) & IO.Path.DirectorySeparatorChar
 
     Public Function ReadKey(ByVal strINIFileName As String, ByVal strSection As String, ByVal strKey As String) As String
         Dim lngLen As Integer

@@ -42,6 +42,16 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        'The UDP port on this machine on which Helmsman takes its stop and resume messages.
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("8301")> _
+        Public ReadOnly Property HelmsmanPort() As Integer
+            Get
+                Return CType(Me("HelmsmanPort"), Integer)
+            End Get
+        End Property
     End Class
 End Namespace
 
