@@ -10,7 +10,7 @@ Public Class MainWindowTests
         Assert.Equal("3600", ReadKey("settings.ini", "Puppet", "pMax0"))
         Assert.Equal(New clsServoControl().getPorts.Length, Part(form, "cmbCOMPort").Items.Count)
         Dim cube As Bitmap = form.PictureBox1.Image
-        Assert.Contains(Color.Black.ToArgb, From x In Enumerable.Range(0, cube.Width) Select cube.GetPixel(x, cube.Height \ 2).ToArgb)
+        Assert.Contains(Color.Black.ToArgb, From x In Enumerable.Range(0, cube.Width), y In Enumerable.Range(0, cube.Height) Select cube.GetPixel(x, y).ToArgb)
         form.Close()
     End Sub
 

@@ -13,11 +13,27 @@ Public Module Program
     ''' settings.ini in a folder of its own.
     ''' </summary>
     Public Function StartMain() As frmMain
+        ' A window that a failed test left open is closed as the user would close it.
+        For Each open In Application.OpenForms.OfType(Of frmMain).ToList
+            open.Close()
+        Next
         Global.TrackSkull.My.MyProject.Forms.frmMain = Nothing
         Global.TrackSkull.My.MyProject.Forms.dlgPuppetOptions = Nothing
         Global.TrackSkull.My.MyProject.Forms.dlgOutput = Nothing
         strINIFilePath = Directory.CreateDirectory(Path.Combine(Work, Guid.NewGuid.ToString)).FullName & Path.DirectorySeparatorChar
+        ' The module state of a fresh start.
         bolFirst = True
+        bolSlowJoyStick = False
+        bolJoystickConnected = False
+        bolPuppet = False
+        audioLoaded = False
+        intReadingsTotal = 0
+        iFilterHT = 0
+        iFilterJS = 0
+        iRatio = 0
+        dblMidYaw = 0
+        dblMidPitch = 0
+        dblMidRoll = 0
         Dim form As frmMain = Global.TrackSkull.My.MyProject.Forms.frmMain
         form.Show()
         Application.DoEvents()
