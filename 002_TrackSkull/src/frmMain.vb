@@ -76,6 +76,9 @@ Partial Public Class frmMain
         ' The lists come first, so the saved port and camera can be chosen from them.
         btnRefresh_Click(Nothing, Nothing)
         cmbCamera.Items.AddRange(trackIR.getCameras)
+        ' As in Test Communication, 9600 baud until the settings say otherwise; cards without a
+        ' baud rate leave the box disabled, but openPort still reads it.
+        cmbBaudRate.SelectedIndex = 0
         LoadSettingsINI()
 
         mainCube = New Cube(100)

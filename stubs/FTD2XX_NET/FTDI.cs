@@ -36,7 +36,9 @@ namespace FTD2XX_NET
         public FT_STATUS Write(byte[] data, int numBytesToWrite, ref uint numBytesWritten)
         {
             if (file == null) return FT_STATUS.FT_DEVICE_NOT_OPENED;
-            File.WriteAllText(file, string.Join(" ", data.Take(numBytesToWrite)) + "\n");
+            // Written beside it and renamed, so a reader never sees half of it.
+            File.WriteAllText(file + ".new", string.Join(" ", data.Take(numBytesToWrite)) + "\n");
+            if (File.Exists(file)) File.Replace(file + ".new", file, null); else File.Move(file + ".new", file);
             numBytesWritten = (uint)numBytesToWrite;
             return FT_STATUS.FT_OK;
         }
