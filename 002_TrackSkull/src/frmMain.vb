@@ -156,10 +156,12 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' On saving writes value under the key and answers it; on loading answers the stored value.
+    ''' An empty value is not written, so it loads as "0": the channels' boxes that no dialog shows
+    ''' (modVarsFunc.Initialize) start empty, and the exports read them as numbers.
     ''' </summary>
     Private Function iniKey(ByVal save As Boolean, ByVal section As String, ByVal key As String, ByVal value As Object) As String
         If save Then
-            WriteKey("settings.ini", section, key, value)
+            If CStr(value) <> "" Then WriteKey("settings.ini", section, key, value)
             Return value
         End If
         Return ReadKey("settings.ini", section, key)
@@ -443,10 +445,10 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Keeps the form responsive until timeTotal reaches ticks.
+    ''' Keeps the form responsive until timeTotal reaches ticks, or Stop stops it.
     ''' </summary>
     Private Sub waitUntil(ByVal ticks As Double)
-        Do While timeTotal.Elapsed.Ticks < ticks
+        Do While timeTotal.IsRunning AndAlso timeTotal.Elapsed.Ticks < ticks
             Application.DoEvents()
             Sleep(1)
         Loop

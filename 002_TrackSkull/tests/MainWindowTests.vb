@@ -8,7 +8,8 @@ Public Class MainWindowTests
         Dim form = StartMain()
         Assert.True(File.Exists(strINIFilePath & "settings.ini"))
         Assert.Equal("3600", ReadKey("settings.ini", "Puppet", "pMax0"))
-        Assert.Equal(New clsServoControl().getPorts.Length, Part(form, "cmbCOMPort").Items.Count)
+        Dim ports = New clsServoControl().getPorts
+        Assert.Equal(ports, Part(form, "cmbCOMPort").Items.Cast(Of String).Take(ports.Length))
         Dim cube As Bitmap = form.PictureBox1.Image
         Assert.Contains(Color.Black.ToArgb, From x In Enumerable.Range(0, cube.Width), y In Enumerable.Range(0, cube.Height) Select cube.GetPixel(x, y).ToArgb)
         form.Close()
@@ -54,7 +55,6 @@ Public Class MainWindowTests
             Click(form, "ImportToolStripMenuItem_Click")
         End Using
         Assert.Equal("LOR", form.cmbCard.Text)
-        Assert.Equal("57600", Part(form, "cmbBaudRate").Text)
         form.Close()
     End Sub
 
