@@ -9,7 +9,8 @@ Public Class MainWindowTests
         Assert.True(File.Exists(strINIFilePath & "settings.ini"))
         Assert.Equal("3600", ReadKey("settings.ini", "Puppet", "pMax0"))
         Dim ports = New clsServoControl().getPorts
-        Assert.Equal(ports, Part(form, "cmbCOMPort").Items.Cast(Of String).Take(ports.Length))
+        Dim listed As ComboBox = Part(form, "cmbCOMPort")
+        Assert.Equal(ports, listed.Items.Cast(Of String).Take(ports.Length))
         Dim cube As Bitmap = form.PictureBox1.Image
         Assert.Contains(Color.Black.ToArgb, From x In Enumerable.Range(0, cube.Width), y In Enumerable.Range(0, cube.Height) Select cube.GetPixel(x, y).ToArgb)
         form.Close()
