@@ -55,6 +55,21 @@ Public Class clsServoControl
         End Get
     End Property
 
+    Public Sub listPorts(ByVal items As ComboBox.ObjectCollection)
+        items.Clear()
+        items.AddRange(getPorts)
+        Try
+            ' ENTTEC entries follow the serial ports. Any error while probing is swallowed, so the
+            ' form still opens with serial ports only.
+            If getENTTECs Then
+                items.Add("ENTTEC_Open")
+                items.Add("ENTTEC_Pro")
+            End If
+        Catch
+
+        End Try
+    End Sub
+
     Public Property selectedCard() As String
         Get
             Return _curCard

@@ -265,16 +265,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub btnRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRefresh.Click
-        cmbCOMPort.Items.Clear()
-        cmbCOMPort.Items.AddRange(servoController.getPorts)
-        Try
-            ' ENTTEC entries follow the serial ports, as in Test Communication.
-            If servoController.getENTTECs Then
-                cmbCOMPort.Items.Add("ENTTEC_Open")
-                cmbCOMPort.Items.Add("ENTTEC_Pro")
-            End If
-        Catch
-        End Try
+        servoController.listPorts(cmbCOMPort.Items)
     End Sub
 
     Private Sub btnPuppetOptions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPuppetOptions.Click

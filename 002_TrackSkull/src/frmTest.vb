@@ -23,18 +23,7 @@ Public Class frmTest
     Private Sub frmTest_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
 
-        cmbCOMPort.Items.Clear()
-        cmbCOMPort.Items.AddRange(servoController.getPorts)
-        Try
-            ' ENTTEC entries follow the serial ports. Any error while probing is swallowed, so the
-            ' form still opens with serial ports only.
-            If servoController.getENTTECs Then
-                cmbCOMPort.Items.Add("ENTTEC_Open")
-                cmbCOMPort.Items.Add("ENTTEC_Pro")
-            End If
-        Catch
-
-        End Try
+        servoController.listPorts(cmbCOMPort.Items)
         cmbBaudRate.SelectedIndex = 0
         cmbCOMPort.SelectedIndex = 0
         ' Setting the index raises SelectedIndexChanged, which loads the miniSSC range. It runs

@@ -96,14 +96,18 @@ Public Class ControllerTests
     End Sub
 
     <Fact>
-    Public Sub BocExtrasAndTheEyeMenuReachTheirChannels()
+    Public Sub BocExtrasTheHelmsmanLinkAndTheEyeMenuReachTheirChannels()
         Dim form = StartMain()
         pEnable(9).Checked = True
         pServo(9).Value = 30
         pEnable(11).Checked = True
         pServo(11).Value = 40
         pValue(0).Value = 77
+        pEnable(12).Checked = True
+        Dim helmsman As New Net.Sockets.UdpClient(New Net.IPEndPoint(Net.IPAddress.Loopback, Global.TrackSkull.My.MySettings.Default.HelmsmanPort))
+        helmsman.Client.ReceiveTimeout = 5000
         ConnectPuppet(form, "DMX BoC", "ENTTEC_Pro")
+        Assert.Equal("STOP", Text.Encoding.ASCII.GetString(helmsman.Receive(Nothing)))
         Assert.Equal(255, DmxBytes(_dmx)(4 + 30))
         Assert.Equal(77, DmxBytes(_dmx)(4 + 40))
 
@@ -114,6 +118,8 @@ Public Class ControllerTests
 
         Click(form, "btnConnect_Click")
         Assert.Equal(0, DmxBytes(_dmx)(4 + 30))
+        Assert.Equal("PLAY", Text.Encoding.ASCII.GetString(helmsman.Receive(Nothing)))
+        helmsman.Close()
         form.Close()
     End Sub
 
