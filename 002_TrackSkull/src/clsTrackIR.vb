@@ -54,6 +54,7 @@ Public Class clsTrackIR
         _camera.SetLED(NP_LED.ILLUMINATION_LEDS, True)
         _camera.Start()
         tmrCamera.Start()
+        DebugWriteLine("Camera " & index + 1 & " started")
     End Sub
 
     Public Sub stopCamera()

@@ -87,6 +87,7 @@ Partial Public Class frmMain
 
         tmrFPS.Start()
         bolFirst = False
+        DebugWriteLine("Started, version " & My.Application.Info.Version.ToString)
     End Sub
 
     Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
@@ -230,7 +231,9 @@ Partial Public Class frmMain
             bolJoystickConnected = True
             bolSlowJoyStick = True
             tmrJoyStick.Start()
+            DebugWriteLine("Joystick connected")
         Else
+            DebugWriteLine("No joystick found")
             MessageBox.Show("No joystick was found. Please attach one and try again.", "Joystick", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
@@ -281,6 +284,7 @@ Partial Public Class frmMain
             btnConnect.Text = "Connect"
             lblStatus.Text = "Currently not connected..."
             setPuppetOptions(True)
+            DebugWriteLine("Puppet mode disconnected")
             Exit Sub
         End If
 
@@ -302,6 +306,7 @@ Partial Public Class frmMain
                 setPuppetOptions(False)
                 bocExtras(True)
                 tmrPuppet.Start()
+                DebugWriteLine("Puppet mode connected: " & cmbCard.Text & " on " & cmbCOMPort.Text & " at " & cmbBaudRate.Text)
             Else
                 MessageBox.Show("Unable to open comm port")
             End If
@@ -371,6 +376,7 @@ Partial Public Class frmMain
         intFPSCount = 0
         setRecordButtons(False)
         bolRecord = True
+        DebugWriteLine("Recording at " & dblFPS & " FPS")
         ' The loop runs from the timer, so this click returns first.
         tmrRecord.Start()
     End Sub
@@ -396,7 +402,10 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub picStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles picStop.Click
-        If bolRecord Then intReadingsTotal = intReadings
+        If bolRecord Then
+            intReadingsTotal = intReadings
+            DebugWriteLine("Recorded " & intReadingsTotal & " readings in " & timeTotal.Elapsed.TotalSeconds & " s")
+        End If
         bolRecord = False
         bolRePlay = False
         tmrRecord.Stop()

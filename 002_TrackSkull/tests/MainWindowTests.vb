@@ -79,9 +79,12 @@ Public Class MainWindowTests
         Dim debugFile = "C:\TrackSkullDebug.txt"
         File.Delete(debugFile)
         Click(form, "DebugToolStripMenuItem_Click")
-        DebugWriteLine("probe line")
+        Environment.SetEnvironmentVariable("DIRECTINPUT_FILE", Path.Combine(Work, "no joystick"))
+        Using New Dialogs()
+            Click(form, "btnJSConnect_Click")
+        End Using
         debugToFile = False
-        Assert.Contains("probe line", File.ReadAllText(debugFile))
+        Assert.Contains("No joystick found", File.ReadAllText(debugFile))
         Assert.EndsWith("{DEBUG MODE}", form.Text)
         form.Close()
     End Sub
