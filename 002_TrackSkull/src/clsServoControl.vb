@@ -55,12 +55,14 @@ Public Class clsServoControl
         End Get
     End Property
 
+    ''' <summary>
+    ''' Fills a port list: the serial ports, then the ENTTEC entries when an interface answers.
+    ''' </summary>
     Public Sub listPorts(ByVal items As ComboBox.ObjectCollection)
         items.Clear()
         items.AddRange(getPorts)
         Try
-            ' ENTTEC entries follow the serial ports. Any error while probing is swallowed, so the
-            ' form still opens with serial ports only.
+            ' Any error while probing is swallowed, so the list still holds the serial ports.
             If getENTTECs Then
                 items.Add("ENTTEC_Open")
                 items.Add("ENTTEC_Pro")
