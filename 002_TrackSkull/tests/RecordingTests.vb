@@ -18,10 +18,16 @@ Public Class RecordingTests
     End Sub
 
     <Fact>
-    Public Sub RecordTakesThirtyReadingsASecondAndReplayPlaysThemBack()
+    Public Sub WithAudioLoadedRecordTakesThirtyReadingsASecondAndReplayPlaysThemBack()
         Dim form = StartMain()
-        form.wmPlayer.URL = Path.Combine(Work, "song.wav")
-        audioLoaded = True
+        Dim song = Path.Combine(Work, "song.wav")
+        File.WriteAllBytes(song, New Byte(43) {})
+        form.LoadAudioFile.FileName = song
+        Using New Dialogs()
+            Click(form, "picBrowse_Click")
+        End Using
+        Assert.Equal(song, form.wmPlayer.URL)
+        Assert.True(audioLoaded)
         Record(form, 2, 0.5)
         Assert.InRange(intReadingsTotal, 50, 70)
         Assert.Equal(0.5, dblReadings(intReadingsTotal - 1, 3))
