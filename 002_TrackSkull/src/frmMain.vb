@@ -98,7 +98,8 @@ Partial Public Class frmMain
         tmrPuppet.Stop()
         tmrJoyStick.Stop()
         tmrFPS.Stop()
-        servoController.closePort()
+        ' Disconnecting also runs the extras of a disconnect, such as letting Helmsman resume.
+        If bolPuppet Then btnConnect_Click(Nothing, Nothing)
         trackIR.stopCamera()
         If joystick IsNot Nothing Then joystick.Release()
     End Sub
