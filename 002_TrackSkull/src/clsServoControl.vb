@@ -72,6 +72,24 @@ Public Class clsServoControl
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Tells the user and answers True when card cannot go on port. Checks run in order: both are
+    ''' needed, controllers whose name starts with "DMX" need an ENTTEC entry, and all others need
+    ''' a serial port; "LOR (DMX)" counts as non-DMX here.
+    ''' </summary>
+    Public Shared Function refusesPort(ByVal card As String, ByVal port As String) As Boolean
+        If String.IsNullOrEmpty(card) Or String.IsNullOrEmpty(port) Then
+            MessageBox.Show("Please select a Controller and Port.", "Controller/Port Mismatch", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        ElseIf card.StartsWith("DMX") And Not port.StartsWith("ENTTEC") Then
+            MessageBox.Show("DMX controllers must be connected via an ENTTEC port.")
+        ElseIf Not card.StartsWith("DMX") And port.StartsWith("ENTTEC") Then
+            MessageBox.Show("Non-DMX controllers must be connected via a com port (not ENTTEC).")
+        Else
+            Return False
+        End If
+        Return True
+    End Function
+
     Public Property selectedCard() As String
         Get
             Return _curCard

@@ -291,14 +291,7 @@ Partial Public Class frmMain
 
         servoController.selectedCard = cmbCard.Text
         servoController.selectedPort = cmbCOMPort.Text
-        ' The same checks as Test Communication.
-        If String.IsNullOrEmpty(cmbCard.Text) Or String.IsNullOrEmpty(cmbCOMPort.Text) Then
-            MessageBox.Show("Please select a Controller and Port.", "Controller/Port Mismatch", MessageBoxButtons.OK, MessageBoxIcon.Error)
-        ElseIf cmbCard.Text.StartsWith("DMX") And Not cmbCOMPort.Text.StartsWith("ENTTEC") Then
-            MessageBox.Show("DMX controllers must be connected via an ENTTEC port.")
-        ElseIf Not cmbCard.Text.StartsWith("DMX") And cmbCOMPort.Text.StartsWith("ENTTEC") Then
-            MessageBox.Show("Non-DMX controllers must be connected via a com port (not ENTTEC).")
-        Else
+        If Not clsServoControl.refusesPort(cmbCard.Text, cmbCOMPort.Text) Then
             If cmbCard.Text = "Parallax" Then servoController.setParallax38K4(cmbCOMPort.Text)
             If servoController.openPort(cmbCOMPort.Text, cmbBaudRate.Text) Then
                 bolPuppet = True

@@ -96,18 +96,7 @@ Public Class frmTest
         servoController.selectedPort = cmbCOMPort.Text
 
 
-        ' Checks run in order. Controllers whose name starts with "DMX" need an ENTTEC entry, and
-        ' all others need a COM port; "LOR (DMX)" counts as non-DMX here.
-        If String.IsNullOrEmpty(cmbController.Text) Or String.IsNullOrEmpty(cmbCOMPort.Text) Then
-            MessageBox.Show("Please select a Controller and Port.", "Controller/Port Mismatch", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Exit Sub
-
-        ElseIf cmbController.Text.StartsWith("DMX") And Not cmbCOMPort.Text.StartsWith("ENTTEC") Then
-            MessageBox.Show("DMX controllers must be connected via an ENTTEC port.")
-            Exit Sub
-
-        ElseIf Not cmbController.Text.StartsWith("DMX") And cmbCOMPort.Text.StartsWith("ENTTEC") Then
-            MessageBox.Show("Non-DMX controllers must be connected via a com port (not ENTTEC).")
+        If clsServoControl.refusesPort(cmbController.Text, cmbCOMPort.Text) Then
             Exit Sub
 
         Else
