@@ -941,7 +941,7 @@ Partial Class frmMain
         '
         'tmrFPS
         '
-        Me.tmrFPS.Interval = 1000
+        Me.tmrFPS.Interval = 500
         '
         'StatusStrip1
         '
