@@ -139,6 +139,8 @@ Public Class clsServoControl
         ' The name is stored before opening, so isConnected and closePort follow it even when
         ' the open fails.
         _comPort = CommPort
+        ' closePort then releases only the interface, so an open serial port is closed here.
+        If (CommPort.StartsWith("ENTTEC") And _port.IsOpen) Then _port.Close()
 
         If (CommPort = "ENTTEC_Open") Then
             If (_openDMX.Connected) Then _openDMX.Done(False)
@@ -480,7 +482,7 @@ Public Class clsServoControl
             lc /= 2
         Next n
 
-        For n = 6 To 11 Step 1
+        For n = 6 To 12 Step 1
             p3(n - 6) = p1(n)
         Next n
         n3 = 1
@@ -523,8 +525,6 @@ Public Class clsServoControl
     End Sub
 
     Private Sub SSC32(ByVal ServoNumber As Integer, ByVal ServoPos As Integer)
-        ' Drops bytes still queued for sending, so only this newest command goes out.
-        _port.DiscardOutBuffer()
         ' Servo 3 at 1500 is sent as "#3 P1500" followed by a carriage return.
         _port.Write("#" & ServoNumber & " P" & ServoPos & vbCr)
     End Sub

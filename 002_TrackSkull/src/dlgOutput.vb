@@ -81,12 +81,16 @@ Public Class dlgOutput
     End Sub
 
     ''' <summary>
-    ''' Cancelling keeps focus in the box until the text is numeric and at least zero.
+    ''' Cancelling keeps focus in the box until the text is numeric, fits an Integer and is at least
+    ''' zero.
     ''' </summary>
     Private Sub Number_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtMinJS3.Validating, txtMaxJS3.Validating, txtMinJSB3.Validating, txtMaxJSB3.Validating, txtDfltJS3.Validating, txtMinJS2.Validating, txtMaxJS2.Validating, txtMinJSB2.Validating, txtMaxJSB2.Validating, txtDfltJS2.Validating, txtMinJS1.Validating, txtMaxJS1.Validating, txtMinJSB1.Validating, txtMaxJSB1.Validating, txtDfltJS1.Validating, txtMinX.Validating, txtMaxX.Validating, txtMinY.Validating, txtMaxY.Validating, txtMinZ.Validating, txtMaxZ.Validating, txtDfltX.Validating, txtDfltY.Validating, txtDfltZ.Validating
 
         If Not IsNumeric(sender.text) Then
             MessageBox.Show("Value must be numeric")
+            e.Cancel = True
+        ElseIf Math.Abs(CDbl(sender.text)) > Integer.MaxValue Then
+            MessageBox.Show("Value is too large.")
             e.Cancel = True
         ElseIf CInt(sender.text) < 0 Then
             MessageBox.Show("Value must be non-negative.")
@@ -214,7 +218,7 @@ Public Class dlgOutput
             Else
                 iScale(i) = oDefaultLocal(i) - oMinLocal(i)
             End If
-            If pReverse(i).Checked = True Then
+            If oReverse(i).Checked = True Then
                 iScale(i) = -1 * iScale(i)
             End If
         Next i
@@ -369,12 +373,9 @@ Public Class dlgOutput
             Else
                 iScale(i) = oDefaultLocal(i) - oMinLocal(i)
             End If
-            If pReverse(i).Checked = True Then
-                iScale(i) = -1 * iScale(i)
-            End If
         Next i
 
-        ' This second reverse pass flips the sign again for each checked oReverse box.
+        ' Each checked oReverse box flips the sign, as in the VSA export.
         For i = 0 To 5
             If oReverse(i).Checked = True Then
                 iScale(i) = -1 * iScale(i)

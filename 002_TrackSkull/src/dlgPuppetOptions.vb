@@ -3,11 +3,12 @@ Public Class dlgPuppetOptions
         'Verify that no servo numbers are repeated and the Min.Def.Max values are all fine
         'Check for unique servo numbers
 
-        For iCnt = 0 To 7 Step 1
+        For iCnt = 0 To 10 Step 1
             If pEnable(iCnt).Checked Then
-                ' Starting at iCnt + 1 compares each pair of entries 0 to 8 once. A shared number
-                ' counts as a duplicate only when both channels are enabled.
-                For iCnt2 = iCnt + 1 To 8 Step 1
+                ' Starting at iCnt + 1 compares each pair of entries 0 to 11 once, the power,
+                ' battle-switch and eye channels included. A shared number counts as a duplicate
+                ' only when both channels are enabled.
+                For iCnt2 = iCnt + 1 To 11 Step 1
                     If pEnable(iCnt2).Checked AndAlso pServo(iCnt).Value = pServo(iCnt2).Value Then
                         MessageBox.Show("All channels must have a unique servo number.", "Duplicate Servo Number(s)", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
@@ -92,6 +93,7 @@ Public Class dlgPuppetOptions
 
         ' IsNumeric accepts decimals, and CInt rounds half to even, so "2400.5" is read as 2400.
         If Not IsNumeric(sender.text) Then MessageBox.Show("Value must be numeric") : e.Cancel = True : Exit Sub
+        If Math.Abs(CDbl(sender.text)) > Integer.MaxValue Then MessageBox.Show("Value is too large.") : e.Cancel = True : Exit Sub
         If CInt(sender.text) < 0 Then MessageBox.Show("Value must be non-negative.") : e.Cancel = True : Exit Sub
 
     End Sub

@@ -62,7 +62,7 @@ Module modVarsFunc
     ''' TimeSpan ticks are 100 ns, so there are 10,000 per millisecond.
     ''' </summary>
     Public Const intTicksPermS As Integer = 10000
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
+    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
     Public dblWaitMS As Double = 31.5
     Public dblFPS As Double = 30

@@ -142,8 +142,20 @@ Public Class ControllerTests
             pMin(1).Text = "3100"
             Click(options, "OK_Button_Click")
             Assert.Contains("MINIMUM values must be less than or equal to the DEFAULT", shown.All)
+            pMin(1).Text = "99999999999"
+            Dim check As New ComponentModel.CancelEventArgs
+            Run(options, "txtMinX_Validating", pMin(1), check)
+            Assert.True(check.Cancel)
+            Assert.Contains("Value is too large.", shown.All)
+            ' The power relay on a head channel's servo.
+            pEnable(9).Checked = True
+            pServo(9).Value = 5
+            pMin(1).Text = "2400"
+            shown.Texts.Clear()
+            Click(options, "OK_Button_Click")
+            Assert.Contains("unique servo number", shown.All)
         End Using
-        pMin(1).Text = "2400"
+        pEnable(9).Checked = False
         Click(options, "OK_Button_Click")
         Assert.Equal(DialogResult.OK, options.DialogResult)
     End Sub

@@ -63,6 +63,11 @@ Public Class RecordingTests
         Using shown As New Dialogs()
             Click(export, "OK_Button_Click")
             Assert.Contains("No recording found", shown.All)
+            export.txtMinX.Text = "99999999999"
+            Dim check As New ComponentModel.CancelEventArgs
+            Run(export, "Number_Validating", export.txtMinX, check)
+            Assert.True(check.Cancel)
+            export.txtMinX.Text = "2400"
         End Using
 
         intReadingsTotal = 3
@@ -77,16 +82,27 @@ Public Class RecordingTests
         End Using
         Assert.Equal({" 2", "0  4  0  1  3000  3000", "0  4  2  3  3300  3300"}, File.ReadAllLines(export.txtFile.Text))
 
+        ' The dialog's own reverse box decides, whatever puppet mode's says.
+        export = Global.TrackSkull.My.MyProject.Forms.dlgOutput
+        export.Show()
+        export.txtFile.Text = Path.Combine(Work, "motion.txt")
+        oReverse(3).Checked = True
+        Using New Dialogs()
+            Click(export, "OK_Button_Click")
+        End Using
+        Assert.Equal("0  4  2  3  2700  2700", File.ReadAllLines(export.txtFile.Text).Last)
+
         export = Global.TrackSkull.My.MyProject.Forms.dlgOutput
         export.Show()
         export.txtFile.Text = Path.Combine(Work, "motion.lms")
         export.radLOR.Checked = True
+        pReverse(3).Checked = True
         Using New Dialogs()
             Click(export, "OK_Button_Click")
         End Using
         Dim lms = File.ReadAllText(export.txtFile.Text)
         Assert.Contains("circuit=""4""", lms)
-        Assert.Contains("startCentisecond=""0"" endCentisecond=""7"" startIntensity=""3000"" endIntensity=""3300""", lms)
+        Assert.Contains("startCentisecond=""0"" endCentisecond=""7"" startIntensity=""3000"" endIntensity=""2700""", lms)
         form.Close()
     End Sub
 End Class

@@ -98,4 +98,4 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
     return 1;
 }
 
-void Sleep(long long ms) { usleep((useconds_t)(ms * 1000)); }
+void Sleep(unsigned int ms) { usleep((useconds_t)ms * 1000); }
