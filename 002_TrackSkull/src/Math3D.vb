@@ -12,22 +12,22 @@ Public Class Math3D
         ''' Integer and Single overloads widen to Double; the parameterless one leaves the point at
         ''' (0, 0, 0).
         ''' </summary>
-        Public Sub New(ByVal x__1 As Integer, ByVal y__2 As Integer, ByVal z__3 As Integer)
-            Me.X = x__1
-            Me.Y = y__2
-            Me.Z = z__3
+        Public Sub New(ByVal x As Integer, ByVal y As Integer, ByVal z As Integer)
+            Me.X = x
+            Me.Y = y
+            Me.Z = z
         End Sub
 
-        Public Sub New(ByVal x__1 As Single, ByVal y__2 As Single, ByVal z__3 As Single)
-            Me.X = x__1
-            Me.Y = y__2
-            Me.Z = z__3
+        Public Sub New(ByVal x As Single, ByVal y As Single, ByVal z As Single)
+            Me.X = x
+            Me.Y = y
+            Me.Z = z
         End Sub
 
-        Public Sub New(ByVal x__1 As Double, ByVal y__2 As Double, ByVal z__3 As Double)
-            Me.X = x__1
-            Me.Y = y__2
-            Me.Z = z__3
+        Public Sub New(ByVal x As Double, ByVal y As Double, ByVal z As Double)
+            Me.X = x
+            Me.Y = y
+            Me.Z = z
         End Sub
 
         Public Sub New()
