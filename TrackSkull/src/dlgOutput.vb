@@ -184,7 +184,6 @@ Public Class dlgOutput
         Dim intPointsUsed(8) As Integer
         Dim output(8) As Integer
 
-        Dim intReadingsToUse As Integer
         Dim intDupCheck As Integer
         Dim i As Integer
         Dim outFile As IO.StreamWriter
